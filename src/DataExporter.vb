@@ -4,7 +4,7 @@ Public Class DataExporter
     Public Shared Nwind As String = "Provider=Microsoft.JET.OLEDB.4.0;data source=" & _
     HttpContext.Current.Server.MapPath("app_data\nwind.mdb")
 
-    Public Shared SqlCon As String = "Server=dbserver.example;uid=DB_USER;pwd=DB_PASSWORD;database=mvldb"
+    Public Shared SqlCon As String = Configuration.WebConfigurationManager.ConnectionStrings("SqlCon").ConnectionString
 
     Function Export(ByVal DT As DataTable, Optional ByVal Charsep As String = ";") As String
         Dim SB As New Text.StringBuilder("")
