@@ -148,7 +148,10 @@ void Execute(string sql, IEnumerable<KeyValuePair<string, object>> parameters, B
     lock (db)
     {
         using var command = db.CreateCommand();
-        command.CommandText = Regex.Replace(sql, @"\b\w+\.dbo\.", "");
+        sql = Regex.Replace(sql, @"\b\w+\.dbo\.", "");
+        // SQL Server names a selected t.Col "Col", which an ORDER BY may name alone: SQLite needs the alias.
+        command.CommandText = Regex.Replace(sql, @"\bSELECT\b.*?\bFROM\b", m => Regex.Replace(m.Value,
+            @"\b[A-Za-z_]\w*\.([A-Za-z_]\w*)(?=\s*(,|\bFROM\b))", "$0 AS $1"), RegexOptions.Singleline | RegexOptions.IgnoreCase);
         foreach (var (name, value) in parameters)
             command.Parameters.AddWithValue(name, value);
         using var reader = command.ExecuteReader();
