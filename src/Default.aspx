@@ -1,7 +1,7 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="Tracking._Default" %>
 <!DOCTYPE html>
 <html>
-<head><title>Tracking</title></head>
+<head><meta charset="utf-8" /><title>Tracking</title></head>
 <body>
 <form id="form1" runat="server">
 <p><asp:HyperLink ID="HyperLink1" runat="server" /> <asp:Label ID="lblUserName" runat="server" /> <asp:Label ID="lblToday" runat="server" /></p>
