@@ -8,7 +8,7 @@ cd "$(dirname "$0")"
 root=$PWD
 run=$(mktemp -d)
 
-command -v fastcgi-mono-server4 >/dev/null && command -v nginx >/dev/null || {
+dpkg -s mono-complete mono-fastcgi-server4 nginx >/dev/null 2>&1 || {
     apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-complete mono-fastcgi-server4 nginx
 }
 dotnet build src/App.vbproj && dotnet build mvc && dotnet build stubs
