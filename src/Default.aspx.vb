@@ -68,7 +68,7 @@ Public Class _Default
 
     Private Sub GetHeading(ByVal ArCode As String, ByVal DocNo As String)
         Dim SQL As String = ""
-        If Not Session("UserID") Is Nothing Then
+        If Not Session("UserID") Is Nothing AndAlso Session("UserGroup").ToString <> "U" Then
             SQL = "SELECT DocNo, Titles, ARCode, ARName1, ARBillAddress, ARTelePhone FROM  mvldb.dbo.TbRoutesIT WHERE (DocNo = @DocNo);"
         Else
             SQL = "SELECT DocNo, Titles, ARCode, ARName1, ARBillAddress, ARTelePhone FROM  mvldb.dbo.TbRoutesIT WHERE (DocNo = @DocNo) AND (ARCode = @ArCode)"
@@ -115,8 +115,8 @@ Public Class _Default
         '------------------------------
         If Not Session("UserID") Is Nothing Then
             If txtDocNo.Text <> "" Then
-                GetHeading("", txtDocNo.Text)
-                GetLogs(txtDocNo.Text)
+                GetHeading(Session("UserID").ToString, txtDocNo.Text)
+                If lblDocNo.Text <> "" OrElse Session("UserGroup").ToString <> "U" Then GetLogs(txtDocNo.Text)
                 Me.ViewState("txtARCode") = Request.QueryString("txtARCode")
             Else
                 lblStatus.Text = "ป้อนเลขที่ใบส่งของ"
@@ -124,7 +124,7 @@ Public Class _Default
         Else
             If Not (txtARCode.Text = "" OrElse txtDocNo.Text = "") Then
                 GetHeading(txtARCode.Text, txtDocNo.Text)
-                GetLogs(txtDocNo.Text)
+                If lblDocNo.Text <> "" Then GetLogs(txtDocNo.Text)
                 Me.ViewState("txtARCode") = Request.QueryString("txtARCode")
             Else
                 lblStatus.Text = "ป้อนรหัสลูกค้า & เลขที่ใบส่งของ"
@@ -134,6 +134,7 @@ Public Class _Default
 
     Private Sub btnListALL_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnListALL.Click
         Dim SQL As String = ""
+        If Session("UserID") Is Nothing Then Response.Redirect("Default.aspx")
         If Session("UserGroup").ToString = "U" Then
             SQL = _
             "SELECT     TbRoutesIT.DocNo, TbRoutesIT.Titles," & _

@@ -21,6 +21,9 @@ Partial Public Class Login
             '-------------------------------------
             cn.Open()
             dr = cmd.ExecuteReader()
+            Session("UserID") = Nothing
+            Session("UserName") = Nothing
+            Session("UserGroup") = Nothing
             If dr.Read Then
                 If CBool(dr("IsActive")) Then
                     StrPassword = EnCryptPassword(Me.txtUserPassword.Text)

@@ -53,6 +53,7 @@ Public Class SiteTests
         Dim page As String = visitor.Submit("Default.aspx", "txtARCode", "PO1", "txtDocNo", "D3", "btnOK", "OK")
         Assert.Contains("ไม่พบรหัสลูกค้า & เลขที่ใบส่งของ", page)
         Assert.DoesNotContain("Sand", page)
+        Assert.DoesNotContain("Unloaded", page)
     End Sub
 
     <Fact>
@@ -75,7 +76,13 @@ Public Class SiteTests
     Public Sub TrackWhileLoggedIn()
         Dim user As Browser = LoggedIn("PO1")
         Assert.Contains("ป้อนเลขที่ใบส่งของ", user.Submit("Default.aspx", "txtDocNo", "", "btnOK", "OK"))
+        Assert.Contains("Delivered", user.Submit("Default.aspx", "txtDocNo", "D1", "btnOK", "OK"))
+        ' Group U users are customers: another customer's document stays hidden from them, not from staff.
         Dim page As String = user.Submit("Default.aspx", "txtDocNo", "D3", "btnOK", "OK")
+        Assert.Contains("ไม่พบรหัสลูกค้า & เลขที่ใบส่งของ", page)
+        Assert.DoesNotContain("Sand", page)
+        Assert.DoesNotContain("Unloaded", page)
+        page = LoggedIn("admin").Submit("Default.aspx", "txtDocNo", "D3", "btnOK", "OK")
         Assert.Contains("id=""lblDocNo"">D3<", page)
         Assert.Contains("Unloaded", page)
     End Sub
@@ -88,6 +95,9 @@ Public Class SiteTests
         Assert.Contains("Cement", page)
         Assert.DoesNotContain("Steel", page)
         Assert.DoesNotContain("Sand", page)
+        ' Once the session has expired, the button still shown leads back to the anonymous page.
+        Dim expired As New Browser() With {.Page = LoggedIn("PO1").Page}
+        Assert.Contains(">LOGIN<", expired.Submit("Default.aspx", "btnListALL", "List All"))
     End Sub
 
     <Fact>

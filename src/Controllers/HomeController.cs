@@ -33,7 +33,7 @@ namespace Tracking.Controllers
                     // Both sides are trimmed, but the comparison stays case-sensitive.
                     if (Code.Trim() == input.Trim())
                     {
-                        Session["Result"] = ExlInput3.Cells[row, 2].Value.ToString();
+                        Session["Result"] = ExlInput3.Cells[row, 2].Value?.ToString();
                         break;
                     }
                 }
