@@ -31,10 +31,6 @@ Partial Public Class Login
                         Session("UserID") = txtUserID.Text
                         Session("UserName") = CStr(dr("UserName"))
                         Session("UserGroup") = CStr(dr("UserGroupID"))
-                    Else
-                        Session("UserID") = Nothing
-                        Session("UserName") = Nothing
-                        Session("UserGroup") = Nothing
                     End If
                 End If
             End If
