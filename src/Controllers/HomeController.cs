@@ -18,22 +18,22 @@ namespace Tracking.Controllers
 
             Session["Result"] = "Not Found";
             var path = Path.Combine(Server.MapPath("~/Reports"), "Tracking.xlsx");
-            FileInfo ExlInput = new FileInfo(path);
-            using (ExcelPackage package = new ExcelPackage(ExlInput))
+            FileInfo workbookFile = new FileInfo(path);
+            using (ExcelPackage package = new ExcelPackage(workbookFile))
             {
                 ExcelWorkbook workBook = package.Workbook;
-                ExcelWorksheet ExlInput3 = workBook.Worksheets["Index"];
+                ExcelWorksheet worksheet = workBook.Worksheets["Index"];
                 // Data starts at row 3 and stops at the first empty code cell, so a blank row
                 // hides every code below it; at most 198 rows are read.
                 for (int row = 3; row <= 200; row++)
                 {
-                    if (ExlInput3.Cells[row, 3].Value == null)
+                    if (worksheet.Cells[row, 3].Value == null)
                         break;
-                    string Code = ExlInput3.Cells[row, 3].Value.ToString();
+                    string Code = worksheet.Cells[row, 3].Value.ToString();
                     // Both sides are trimmed, but the comparison stays case-sensitive.
                     if (Code.Trim() == input.Trim())
                     {
-                        Session["Result"] = ExlInput3.Cells[row, 2].Value?.ToString();
+                        Session["Result"] = worksheet.Cells[row, 2].Value?.ToString();
                         break;
                     }
                 }
