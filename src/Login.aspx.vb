@@ -49,8 +49,8 @@ Partial Public Class Login
         ByteSalted = ByteEncoder.GetBytes(strToEncrypt & salt)
         ByteHash = md5Hasher.ComputeHash(ByteSalted)
         Dim StrHash As String = ""
-        For Each ConvCodeASCII As Byte In ByteHash
-            StrHash += ConvCodeASCII.ToString("x2")
+        For Each HashByte As Byte In ByteHash
+            StrHash += HashByte.ToString("x2")
         Next
         Return StrHash
     End Function
