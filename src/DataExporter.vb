@@ -18,7 +18,7 @@ Public Class DataExporter
         For Each DR In DT.Rows
             For I = 0 To DT.Columns.Count - 1
                 If I > 0 Then SB.Append(Charsep)
-                SB.Append(DR(I).ToString & "")
+                SB.Append(DR(I).ToString)
             Next
             SB.Append(vbNewLine)
         Next
